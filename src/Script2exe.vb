@@ -153,7 +153,7 @@ proc.StandardInput.WriteLine("				}")
 proc.StandardInput.WriteLine("			}")
 proc.StandardInput.WriteLine("			")
 ' Collects only claim or cited-document bullet lines, or lines holding nothing but numbers.
-proc.StandardInput.WriteLine("			if(match($0,/^(・請求項[０-９,，、　 －：]+)|(・引用文献[等０-９,，及および又または、　 －：]+)|([　 ]+[０-９,，、　 －]+)$/)){")
+proc.StandardInput.WriteLine("			if(match($0,/^((・請求項[０-９,，、　 －：]+)|(・引用文献[等０-９,，及および又または、　 －：]+)|([　 ]+[０-９,，、　 －]+))$/)){")
 proc.StandardInput.WriteLine("")
 proc.StandardInput.WriteLine("				sub(/請求項[　 ]*/,""請求項　"");")
 proc.StandardInput.WriteLine("#				sub(/請求項　：/,""請求項："");")
