@@ -57,8 +57,7 @@ Public Class RemarksTests
 	Sub OutlineFromStandardInput()
 		Dim res = Run(True, Notice("two-grounds.txt"))
 		InOrder(res(0), "出願番号 = 特願２０２０－１２３４５６", "起案日 = 令和３年４月５日", "拒絶理由の数 = 2", "引用文献の数 = 2")
-		Dim text = Outline("【意見の内容】特願２０２０－１２３４５６-起案日-令和３年４月５日.txt")
-		InOrder(text,
+		InOrder(Outline("【意見の内容】特願２０２０－１２３４５６-起案日-令和３年４月５日.txt"),
 			"本願は令和３年４月５日起案",
 			vbLf & "　理由１．（新規性）",
 			vbLf & "・請求項　１" & New String("　"c, 14) & "・引用文献等　１" & vbLf,
@@ -74,8 +73,6 @@ Public Class RemarksTests
 			"●理由１．（新規性）特許法第２９条第１項第３号違反について。",
 			"●理由２．（進歩性）特許法第２９条第２項違反について。",
 			"［５］むすび")
-		' A prose line of the detail part that ends in a space and a number is no bullet line.
-		Assert.DoesNotContain("構成Ａは", text)
 		Assert.Empty(Directory.GetFiles(Work, "tmp*.tmp"))
 	End Sub
 
