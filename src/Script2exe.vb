@@ -5,7 +5,7 @@ Imports System.Text
 
 Class Script2exe
 	Public Shared Sub Main(ByVal args() As String)
-		Const intaltxt As String = " {1.3.3 Adaptation for MBCS (P. yedoensis R28) by SUZUKI Taro} "
+		Const interpreterVersion As String = " {1.3.3 Adaptation for MBCS (P. yedoensis R28) by SUZUKI Taro} "
 		' "-f -" makes mawk read its program from standard input, so the script is written to
 		' proc.StandardInput below and the data can only arrive as a file argument.
 		Dim params As String = " -f - "
@@ -356,7 +356,7 @@ proc.StandardInput.WriteLine("}")
 		Catch ex As Exception
 			Console.WriteLine(ex.Message)
 			Console.Error.WriteLine(myname + "の実行には　" + interpreter + "　が必要です。")
-			Console.Error.WriteLine(interpreter + intaltxt + " expected for this EXE.")
+			Console.Error.WriteLine(interpreter + interpreterVersion + " expected for this EXE.")
 		End Try
 		' Deleted only after mawk has exited, because mawk opens the file by path.
 		If Console.IsInputRedirected Then
