@@ -26,7 +26,6 @@ Class Script2exe
 		' Must be False, or the standard input redirection set on the next line is not allowed.
 		psi.UseShellExecute = False
 		psi.RedirectStandardInput = True
-		Dim ostr As String = Nothing
 		Dim tfile As String = Nothing
 		Dim proc As Process = Nothing
 
@@ -38,8 +37,7 @@ Class Script2exe
 			' in the same form as the script's full-width patterns.
 			Dim enc As Encoding = Encoding.GetEncoding("Shift_JIS")
 			Dim sw As New StreamWriter(tfile, False, enc)
-			ostr = Console.In.ReadToEnd()
-			sw.Write(ostr)
+			sw.Write(Console.In.ReadToEnd())
 			sw.Close()
 			' The temp file comes after any user arguments, so it is always the last input file.
 			psi.Arguments += " """ & tfile & """"
